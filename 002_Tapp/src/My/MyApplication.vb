@@ -1,0 +1,10 @@
+Imports System.IO.Pipes
+
+Namespace My
+	
+	Partial Friend Class MyApplication
+		
+		
+	End Class
+	
+End Namespace
