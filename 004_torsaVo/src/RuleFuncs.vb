@@ -343,9 +343,9 @@ Module RuleFuncs
             rules.item("rParentalControl").RemoteAddresses = strResult
             Return True
         Catch ex As Exception
-            st = ex.Message
-            ' Takes "HRESULT:0x" plus eight hex digits (18 characters) so the message can be
-            ' matched against the cases below.
+            ' Spaces are removed so "HRESULT: 0x..." matches. Takes "HRESULT:0x" plus eight hex
+            ' digits (18 characters) so the message can be matched against the cases below.
+            st = Replace(ex.Message, " ", "")
             If InStr(st, "HRESULT:0x") > 0 Then
                 st = Mid(st, InStr(st, "HRESULT:0x"), 18)
             End If

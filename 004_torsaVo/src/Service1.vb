@@ -68,6 +68,14 @@ Public Class Service1
         Me.ServiceName = "torsaVo"
     End Sub
 
+    Protected Overrides Sub OnStart(ByVal args() As String)
+        Settext(False, "Service start." + ControlChars.CrLf)
+        ServerStop = False
+        CommProcess = New mainclass
+        ListenThread = New Threading.Thread(AddressOf CommProcess.MainProcess)
+        ListenThread.Start()
+    End Sub
+
     Protected Overrides Sub OnStop()
         ' Add code here to perform any tear-down necessary to stop your service.
 
