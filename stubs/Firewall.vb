@@ -47,17 +47,22 @@ Public Class FwRules
         Save(list)
     End Sub
 
+    ' What Windows throws for a rule name that is not there.
+    Private Shared Function NotFound() As COMException
+        Return New COMException("The system cannot find the file specified. (Exception from HRESULT: 0x80070002)", &H80070002)
+    End Function
+
     Public Function Item(ByVal name As String) As FWRule
         For Each rule As FWRule In Load()
             If rule.Name = name Then Return rule
         Next
-        Throw New COMException("The system cannot find the file specified. (Exception from HRESULT: 0x80070002)", &H80070002)
+        Throw NotFound()
     End Function
 
     Friend Sub Update(ByVal storedName As String, ByVal rule As FWRule)
         Dim list As List(Of FWRule) = Load()
         Dim i As Integer = list.FindIndex(Function(r) r.Name = storedName)
-        If i < 0 Then Throw New COMException("The system cannot find the file specified. (Exception from HRESULT: 0x80070002)", &H80070002)
+        If i < 0 Then Throw NotFound()
         list(i) = rule
         Save(list)
     End Sub

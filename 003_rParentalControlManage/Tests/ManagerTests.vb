@@ -29,6 +29,12 @@ Public Class ManagerTests
         manager.btn_AddUrl.PerformClick()
     End Sub
 
+    Private Function OpenWithTwoSites() As frmManager
+        OpenWithTwoSites = Dialogs.Open()
+        Add(OpenWithTwoSites, "127.0.0.5", "five")
+        Add(OpenWithTwoSites, "127.0.0.9", "nine")
+    End Function
+
     ''' <summary>M1: a fresh folder gets its data files and the block rule; the box shows the rule's state.</summary>
     <Fact>
     Public Sub OpeningCreatesFilesAndRule()
@@ -100,9 +106,7 @@ Public Class ManagerTests
     ''' <summary>M3: deleting a site removes it, its name and its address from the lists, the files and the rule.</summary>
     <Fact>
     Public Sub DeletingSiteBlocksItsAddressAgain()
-        Dim manager As frmManager = Dialogs.Open()
-        Add(manager, "127.0.0.5", "five")
-        Add(manager, "127.0.0.9", "nine")
+        Dim manager As frmManager = OpenWithTwoSites()
         Pick(manager.lbox_URL, 0)
         manager.btn_DeleteUrl.PerformClick()
         Assert.Equal({"127.0.0.9"}, Items(manager.lbox_URL))
@@ -152,9 +156,7 @@ Public Class ManagerTests
     ''' <summary>M6: picking a site picks its name and the reverse; the hidden button swaps names and addresses.</summary>
     <Fact>
     Public Sub PickingSiteOrNamePicksTheOther()
-        Dim manager As frmManager = Dialogs.Open()
-        Add(manager, "127.0.0.5", "five")
-        Add(manager, "127.0.0.9", "nine")
+        Dim manager As frmManager = OpenWithTwoSites()
         Pick(manager.lbox_URL, 1)
         Assert.Equal(1, manager.lbox_Tittle.SelectedIndex)
         Assert.True(manager.btn_DeleteUrl.Enabled)

@@ -56,15 +56,16 @@ Module glbdefine
         Dim enable As Boolean = ReadRuleEnableConfg()
         Dim found As Boolean = False
         For Each fwRule In CreateObject("HNetCfg.FwPolicy2").Rules
-            If fwRule.Name = "rParentalControl" Then found = True
+            If fwRule.Name = "rParentalControl" Then
+                fwRule.Enabled = enable
+                found = True
+            End If
         Next
         If Not found Then
             Settext(False, "rule rParentalControl missing, creating it.")
             InitRules(CreateDefaultReservIP())
+            CreateObject("HNetCfg.FwPolicy2").Rules.Item("rParentalControl").Enabled = enable
         End If
-        For Each fwRule In CreateObject("HNetCfg.FwPolicy2").Rules
-            If fwRule.Name = "rParentalControl" Then fwRule.Enabled = enable
-        Next
         Settext(False, "rule rParentalControl enabled: " & enable.ToString)
     End Sub
 
