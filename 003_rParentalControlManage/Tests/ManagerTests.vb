@@ -67,6 +67,14 @@ Public Class ManagerTests
         Assert.Equal({"nine", "my web"}, Items(manager.lbox_Tittle))
         Assert.Equal({"127.0.0.5", "127.0.0.9"}, Items(manager.lbox_IP))
         Assert.Empty(Dialogs.Messages)
+
+        ' A rule that cannot be written leaves the lists as they were.
+        File.Delete("firewall-rules.txt")
+        Directory.CreateDirectory("firewall-rules.txt")
+        Add(manager, "127.0.0.7", "seven")
+        Assert.StartsWith("写入规则时出现错误", Dialogs.Messages.Single())
+        Assert.Equal({"127.0.0.9", "127.0.0.5"}, Items(manager.lbox_URL))
+        Assert.Equal({"127.0.0.5", "127.0.0.9"}, Items(manager.lbox_IP))
     End Sub
 
     ''' <summary>M2: the placeholder and a name without a dot are refused with their messages.</summary>

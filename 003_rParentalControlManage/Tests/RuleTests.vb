@@ -35,6 +35,8 @@ Public Class RuleTests
         Assert.Equal("0.0.0.1-10.1.2.2,10.1.2.4-127.0.0.0,127.0.0.2-254.255.255.255", Allow("10.1.2.3"))
         ' An address already allowed, or in no blocked range, changes nothing.
         Assert.Equal("0.0.0.1-127.0.0.0,127.0.0.2-192.168.0.9,192.168.0.11-254.255.255.255", Allow("192.168.0.10", "192.168.0.10", "127.0.0.1"))
+        ' A range cut down to one address stays as that address; later addresses pass over it.
+        Assert.Equal("0.0.0.1-10.0.0.0,10.0.0.3-10.0.0.3,10.0.0.5-10.0.0.8,10.0.0.10-127.0.0.0,127.0.0.2-254.255.255.255", Allow("10.0.0.1", "10.0.0.4", "10.0.0.2", "10.0.0.9", "10.0.0.1"))
     End Sub
 
     <Fact>

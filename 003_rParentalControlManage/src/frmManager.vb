@@ -99,10 +99,12 @@ Public Class frmManager
             End Try
 
             If IpModed Then
-                ' If the rule update fails, the URL is removed again and none of the three files
-                ' are saved.
+                ' If the rule update fails, the URL and its addresses are removed again and none of
+                ' the three files are saved.
                 If ModRules(lbox_IP, IpStrings, lbox_RevIP) = False Then
                     lbox_URL.Items.Remove(url)
+                    lbox_IP.Items.Clear()
+                    lbox_IP.Items.AddRange(IpStrings)
                     Exit Sub
                 End If
 

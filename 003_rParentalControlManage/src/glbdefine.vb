@@ -135,7 +135,7 @@ Module glbdefine
             t3 = Left(a, InStr(a, ".") - 1)
             a = Mid(a, InStr(a, ".") + 1)
 
-            sortitem(j) = t1 * 256 * 256 * 256 + t2 * 256 * 256 + t3 * 256 + a & ":" & t4
+            sortitem(j) = Format(t1 * 256 * 256 * 256 + t2 * 256 * 256 + t3 * 256 + a, "0000000000") & ":" & t4
             j = j + 1
         Next
 
@@ -250,13 +250,15 @@ Module glbdefine
             j = lboxRevip.Items.Count
             For m = 0 To j - 1
                 [short] = lboxRevip.Items(m).ToString
+                ' Any other single address is compared as a range of one.
+                If InStr([short], "-") = 0 AndAlso sortitem(i).CompareTo([short]) <> 0 Then [short] = [short] & "-" & [short]
                 If InStr([short], "-") = 0 Then
-                    If sortitem(i).CompareTo(Mid([short], 1, InStr([short], "-") - 1)) = 0 Then
+                    If sortitem(i).CompareTo([short]) = 0 Then
                         lboxRevip.Items.RemoveAt(m)
                         mark = True
-                        ' An address equal to a range start moves the start up by one. If the
-                        ' range held only two addresses, just the upper one is kept, as a single
-                        ' address.
+                        ' A single address equal to the allowed one is removed. An address equal to
+                        ' a range start moves the start up by one. If the range held only two
+                        ' addresses, just the upper one is kept, as a single address.
                         Exit For
                     End If
                 Else
@@ -337,6 +339,8 @@ Module glbdefine
         tmpStr = Mid(tmpStr, InStr(tmpStr, ".") + 1)
         str3 = Mid(tmpStr, 1, InStr(tmpStr, ".") - 1)
         str4 = Mid(tmpStr, InStr(tmpStr, ".") + 1)
+        ' The borrow is taken from the octets before.
+        If CInt(str4) = 0 Then Return Mid(GetBefore("000." & str1 & "." & str2 & "." & str3), 5) & ".255"
         str4 = CInt(str4) - 1
         Select Case Len(str4)
             Case 1
@@ -355,6 +359,8 @@ Module glbdefine
         tmpStr = Mid(tmpStr, InStr(tmpStr, ".") + 1)
         str3 = Mid(tmpStr, 1, InStr(tmpStr, ".") - 1)
         str4 = Mid(tmpStr, InStr(tmpStr, ".") + 1)
+        ' The carry goes to the octets before.
+        If CInt(str4) = 255 Then Return Mid(GetAfter("000." & str1 & "." & str2 & "." & str3), 5) & ".000"
         str4 = CInt(str4) + 1
         Select Case Len(str4)
             Case 1
@@ -379,7 +385,8 @@ Module glbdefine
             End If
             For i = 0 To RulesSTR.Count - 1
                 ip1 = RulesSTR(i)
-                iptmpstr = Mid(ip1, 1, InStr(ip1, "-") - 1)
+                ' A single address is written as a range of one.
+                iptmpstr = Split(ip1, "-")(0)
                 ip2 = Mid(ip1, InStr(ip1, "-") + 1)
                 ip1 = CInt(Mid(iptmpstr, 1, InStr(iptmpstr, ".") - 1))
                 iptmpstr = Mid(iptmpstr, InStr(iptmpstr, ".") + 1)
@@ -457,8 +464,9 @@ Module glbdefine
         i = 0
         lstBoxOut.Items.Clear()
         Do While Not sr.EndOfStream
-            Dim tmpStr As String = sr.ReadLine
-            lstBoxOut.Items.Add(DeCrypt(tmpStr))
+            Dim tmpStr As String = DeCrypt(sr.ReadLine)
+            ' A line that does not decrypt (DeCrypt has said so) is left out.
+            If tmpStr IsNot Nothing Then lstBoxOut.Items.Add(tmpStr)
         Loop
 
         sr.Close()
@@ -469,16 +477,16 @@ Module glbdefine
     ''' </summary>
     Friend Sub FullFillListBoxFromBASE64(ByVal myfile As String, ByRef lstBoxOut As ListBox)
         Dim i As Integer
-        Dim sr As New System.IO.StreamReader(myfile, System.Text.Encoding.Default)
+        Using sr As New System.IO.StreamReader(myfile, System.Text.Encoding.Default)
 
-        i = 0
-        lstBoxOut.Items.Clear()
-        Do While Not sr.EndOfStream
-            Dim tmpStr As String = sr.ReadLine
-            lstBoxOut.Items.Add(System.Text.Encoding.Default.GetString(Convert.FromBase64String(tmpStr)))
-        Loop
+            i = 0
+            lstBoxOut.Items.Clear()
+            Do While Not sr.EndOfStream
+                Dim tmpStr As String = sr.ReadLine
+                lstBoxOut.Items.Add(System.Text.Encoding.Default.GetString(Convert.FromBase64String(tmpStr)))
+            Loop
 
-        sr.Close()
+        End Using
     End Sub
 
     ''' <summary>
