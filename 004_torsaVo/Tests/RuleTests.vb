@@ -29,6 +29,14 @@ Public Class RuleTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub SetFileChangesOneDayOfAnExistingSchedule()
+        TimeControlInitFile()
+        Dim slots As String = String.Concat(Enumerable.Repeat("01", 24))
+        TimeControlSetFile(2, slots)
+        Assert.Equal("2=" & slots, DeCrypt(File.ReadAllLines(TimeControlFileName)(2)))
+    End Sub
+
     Private Shared Function Allow(ByVal ParamArray addresses() As String) As String
         Assert.True(ModRules(addresses.ToList(), Nothing, New List(Of String)))
         Return CreateObject("HNetCfg.FwPolicy2").Rules.Item("rParentalControl").RemoteAddresses
@@ -41,6 +49,9 @@ Public Class RuleTests
         Assert.Equal("0.0.0.1-127.0.0.0,127.0.0.2-254.255.255.254", Allow("254.255.255.255"))
         Assert.Equal("0.0.0.1-10.1.2.2,10.1.2.4-127.0.0.0,127.0.0.2-254.255.255.255", Allow("10.1.2.3"))
         Assert.Equal("0.0.0.1-127.0.0.0,127.0.0.2-192.168.0.9,192.168.0.11-254.255.255.255", Allow("192.168.0.10", "192.168.0.10", "127.0.0.1"))
+        ' A range cut down to one address stays as that address, until that address is allowed too.
+        Assert.Equal("0.0.0.1-127.0.0.0,127.0.0.2-254.255.255.252,254.255.255.255-254.255.255.255", Allow("254.255.255.253", "254.255.255.254"))
+        Assert.Equal("0.0.0.1-127.0.0.0,127.0.0.2-254.255.255.252", Allow("254.255.255.253", "254.255.255.254", "254.255.255.255"))
         Assert.Single(File.ReadAllLines("firewall-rules.txt"))
     End Sub
 End Class

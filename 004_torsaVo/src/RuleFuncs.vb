@@ -178,11 +178,13 @@ Module RuleFuncs
             For j = 0 To oldrulescount - 1
                 tmpstr = li.Item(j).ToString
                 '情况一，检查是否有相等的网段,有那么插入原有的网段
-                If InStr(tmpstr, "-") = 0 AndAlso FirstIPlist(i).CompareTo(Mid(tmpstr, 1, InStr(tmpstr, "-") - 1)) = 0 Then
+                If InStr(tmpstr, "-") = 0 AndAlso FirstIPlist(i).CompareTo(tmpstr) = 0 Then
                     li.RemoveAt(j)
                     flagIPin = True
                     Exit For
                 End If
+                ' Any other single address is compared as a range of one.
+                If InStr(tmpstr, "-") = 0 Then tmpstr = tmpstr & "-" & tmpstr
 
 
                 '情况二，查找是否有与新加入IP相连的段
@@ -266,6 +268,8 @@ Module RuleFuncs
         tmpStr = Mid(tmpStr, InStr(tmpStr, ".") + 1)
         Dim s3 As String = Mid(tmpStr, 1, InStr(tmpStr, ".") - 1)
         Dim s4 As String = Mid(tmpStr, InStr(tmpStr, ".") + 1)
+        ' The borrow is taken from the octets before.
+        If CInt(s4) = 0 Then Return Mid(GetBefore("000." & s1 & "." & s2 & "." & s3), 5) & ".255"
         s4 = CInt(s4) - 1
         Select Case Len(s4)
             Case 1
@@ -284,6 +288,8 @@ Module RuleFuncs
         tmpStr = Mid(tmpStr, InStr(tmpStr, ".") + 1)
         Dim s3 As String = Mid(tmpStr, 1, InStr(tmpStr, ".") - 1)
         Dim s4 As String = Mid(tmpStr, InStr(tmpStr, ".") + 1)
+        ' The carry goes to the octets before.
+        If CInt(s4) = 255 Then Return Mid(GetAfter("000." & s1 & "." & s2 & "." & s3), 5) & ".000"
         s4 = CInt(s4) + 1
         Select Case Len(s4)
             Case 1
@@ -306,7 +312,8 @@ Module RuleFuncs
 
         For i = 0 To RulesSTR.Count - 1
             strResult = RulesSTR(i)
-            ru2 = Mid(strResult, 1, InStr(strResult, "-") - 1)
+            ' A single address is written as a range of one.
+            ru2 = Split(strResult, "-")(0)
             ru1 = Mid(strResult, InStr(strResult, "-") + 1)
             strResult = CInt(Mid(ru2, 1, InStr(ru2, ".") - 1))
             ru2 = Mid(ru2, InStr(ru2, ".") + 1)

@@ -31,20 +31,18 @@ Module timecontrol
         Dim writer As System.IO.StreamWriter
         Dim i As Integer
 
-        ' Writes only when the file is absent; an existing file is left unchanged.
-        If System.IO.File.Exists(TimeControlFileName) = False Then
-            writer = New System.IO.StreamWriter(TimeControlFileName, False)
+        ' Rewrites the whole file: day d gets s, the other days keep TimeControlStr.
+        writer = New System.IO.StreamWriter(TimeControlFileName, False)
 
-            For i = 0 To TimeControlStr.Length - 1
-                If i = d Then
-                    writer.WriteLine(EnCrypt(CStr(i) & "=" & s))
-                Else
-                    writer.WriteLine(EnCrypt(CStr(i) & "=" & TimeControlStr(i)))
-                End If
+        For i = 0 To TimeControlStr.Length - 1
+            If i = d Then
+                writer.WriteLine(EnCrypt(CStr(i) & "=" & s))
+            Else
+                writer.WriteLine(EnCrypt(CStr(i) & "=" & TimeControlStr(i)))
+            End If
 
-            Next i
-            writer.Close()
-        End If
+        Next i
+        writer.Close()
 
     End Sub
 
