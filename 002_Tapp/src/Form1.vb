@@ -42,6 +42,7 @@ Public Class Form1
             Client.Send(rec, rec.Length)
         Catch ex As Exception
         End Try
+        Client.Close()
     End Sub
 
     Public Sub MainFunction()
@@ -103,7 +104,13 @@ Public Class Form1
             len += ioStream.ReadByte()
             If len >= 0 Then
                 Dim inBuffer As Array = Array.CreateInstance(GetType(Byte), len)
-                ioStream.Read(inBuffer, 0, len)
+                ' A pipe may deliver the bytes in several reads.
+                Dim got As Integer = 0
+                Do While got < len
+                    Dim n As Integer = ioStream.Read(inBuffer, got, len - got)
+                    If n = 0 Then Exit Do
+                    got += n
+                Loop
 
                 Return streamEncoding.GetString(inBuffer)
             Else
