@@ -16,7 +16,7 @@ Public Class frmManager
         Exit Sub
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_AddUrl.Click
+    Private Sub btn_AddUrl_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_AddUrl.Click
         If TextBox1.Text = "请输入网站域名如：www.baidu.com" Then
             MsgBox(TextBox1.Text & "  不要输入域名前面和后面的其他字符。")
             Exit Sub
@@ -200,7 +200,7 @@ Public Class frmManager
 
     End Sub
 
-    Private Sub btn_DeleteUrl_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_DeleteUrl.Click
+    Private Sub btn_DeleteUrl_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_DeleteUrl.Click
         Dim url As String
         Dim ip As System.Net.IPAddress
         Dim ipax() As System.Net.IPAddress
