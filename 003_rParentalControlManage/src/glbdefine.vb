@@ -51,8 +51,7 @@ Module glbdefine
     ' NET_FW_ACTION_
     Public Const NET_FW_ACTION_BLOCK As Integer = 0
     ''' <summary>
-    ''' Action values of the firewall API. EnableQQ and DisableQQ use the literals 1 and 0 for
-    ''' these.
+    ''' Action values of the firewall API: 0 blocks, 1 allows.
     ''' </summary>
     Public Const NET_FW_ACTION_ALLOW As Integer = 1
 
@@ -438,8 +437,7 @@ Module glbdefine
                     ' 0x80070002 is not found; no rule has this name yet, so it is created with
                     ' the same list.
                     Case "HRESULT:0x80070002"
-                        Dim result As Boolean = WriteRule(list)
-                        Return result
+                        Return WriteRule(list)
                     Case Else
                         MsgBox("出现错误" & vbCrLf & ex.Message)
                 End Select
@@ -594,7 +592,7 @@ Module glbdefine
         Try
             For Each fwRule In Rules
                 If InStr(fwRule.Name, QQRules, CompareMethod.Text) > 0 Then
-                    fwRule.Action = 1
+                    fwRule.Action = NET_FW_ACTION_ALLOW
                     EnableQQ = True
 
                 End If
@@ -632,7 +630,7 @@ Module glbdefine
 
             For Each fwRule In Rules
                 If InStr(fwRule.Name, QQRules, CompareMethod.Text) > 0 Then
-                    fwRule.Action = 0
+                    fwRule.Action = NET_FW_ACTION_BLOCK
                     DisableQQ = True
                 End If
             Next
