@@ -20,14 +20,14 @@ Module CryptoFuncs
             ' stxtlen is the last index, not a count. A 24-byte input yields an 8-byte IV and 16
             ' ciphertext bytes.
             stxtlen = bin.Count - ivlen - 1
-            Dim sGetKey(stxtlen) As Byte
+            Dim cipherBytes(stxtlen) As Byte
             For i = 0 To IV.Count - 1
                 IV(i) = bin(i)
             Next
             For i = 0 To stxtlen
-                sGetKey(i) = bin(IV.Count + i)
+                cipherBytes(i) = bin(IV.Count + i)
             Next
-            Return DecryptTextFromMemory(sGetKey, Key, IV)
+            Return DecryptTextFromMemory(cipherBytes, Key, IV)
         Catch ex As Exception
             MsgBox(ex.Message)
             Return Nothing
@@ -48,18 +48,16 @@ Module CryptoFuncs
             End Using
             bin = EncryptTextToMemory(sData, Key, IV)
 
-            Dim szTempKey() As Byte
-            ReDim szTempKey(IV.Count - 1)
-            szTempKey = IV
+            Dim ivAndCipher() As Byte
+            ReDim ivAndCipher(IV.Count - 1)
+            ivAndCipher = IV
             ' ReDim Preserve allocates a new array, so IV itself is not extended; the ciphertext
             ' lands after its 8 bytes.
-            ReDim Preserve szTempKey(IV.Count + bin.Count - 1)
+            ReDim Preserve ivAndCipher(IV.Count + bin.Count - 1)
             For i = 0 To bin.Count - 1
-                szTempKey(IV.Count + i) = bin(i)
+                ivAndCipher(IV.Count + i) = bin(i)
             Next
-            Dim retStr As String
-            retStr = Convert.ToBase64String(szTempKey) '加密字符串
-            Return retStr
+            Return Convert.ToBase64String(ivAndCipher) '加密字符串
         Catch ex As Exception
             MsgBox(ex.Message)
             Return Nothing
