@@ -84,7 +84,7 @@ Module RuleFuncs
         For Each tmpstr In Totallist
             ' Strips spaces, tabs and line-break characters so that text pasted from a list box
             ' parses cleanly.
-            tmpstr = tmpstr.ToString.Trim((" " & ControlChars.Cr & ControlChars.CrLf & ControlChars.CrLf & ControlChars.Tab).ToCharArray())
+            tmpstr = tmpstr.Trim((" " & ControlChars.Cr & ControlChars.CrLf & ControlChars.CrLf & ControlChars.Tab).ToCharArray())
             k = InStr(tmpstr, ".")
 
             '将翻转的结果输出到临时的规则表中
@@ -176,7 +176,7 @@ Module RuleFuncs
             li.Sort()
             oldrulescount = li.Count
             For j = 0 To oldrulescount - 1
-                tmpstr = li.Item(j).ToString
+                tmpstr = li.Item(j)
                 '情况一，检查是否有相等的网段,有那么插入原有的网段
                 If InStr(tmpstr, "-") = 0 AndAlso FirstIPlist(i).CompareTo(tmpstr) = 0 Then
                     li.RemoveAt(j)
@@ -222,7 +222,7 @@ Module RuleFuncs
                 If Mid(tmpstr, 1, InStr(tmpstr, "-") - 1) > FirstIPlist(i) Then
 
 
-                    tmpstr = li.Item(j - 1).ToString
+                    tmpstr = li.Item(j - 1)
                     If Mid(tmpstr, InStr(tmpstr, "-") + 1) > FirstIPlist(i) Then
                         ipChar = Mid(tmpstr, 1, InStr(tmpstr, "-") - 1) & "-" & GetBefore(FirstIPlist(i))
                         li.RemoveAt(j - 1)
@@ -236,7 +236,7 @@ Module RuleFuncs
             Next
             ' No range starts above the address, so the last range is split around it.
             If flagIPin = False Then
-                tmpstr = li.Item(li.Count - 1).ToString
+                tmpstr = li.Item(li.Count - 1)
                 ipChar = Mid(tmpstr, 1, InStr(tmpstr, "-") - 1) & "-" & GetBefore(FirstIPlist(i))
                 li.RemoveAt(li.Count - 1)
                 li.Add(ipChar)
@@ -253,7 +253,7 @@ Module RuleFuncs
         ReDim FirstIPlist(li.Count - 1)
         i = 0
         For Each tmpstr In li
-            FirstIPlist(i) = tmpstr.ToString
+            FirstIPlist(i) = tmpstr
             i += 1
         Next
         If ModOutBoundBlock(FirstIPlist) Then Return True
