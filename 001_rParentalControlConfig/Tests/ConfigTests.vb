@@ -26,7 +26,7 @@ Public Class ConfigTests
         stat.WaitForExit()
     End Function
 
-    ''' <summary>C1: the exemption is added for the install folder's bravaNo.exe, and replaced on a second run.</summary>
+    ''' <summary>The exemption is added for the install folder's bravaNo.exe, and replaced on a second run.</summary>
     <Fact>
     Public Sub FirewallExemptionIsAddedThenReplaced()
         Using form As New rParentalControlConfig.Form1
@@ -44,7 +44,7 @@ Public Class ConfigTests
         Assert.Contains("ApplicationName=" & Application.StartupPath & "\bravaNo.exe" & vbTab, rules(0))
     End Sub
 
-    ''' <summary>C2: the ten files are copied into the data folder, open to all users, and the old log goes.</summary>
+    ''' <summary>The ten files are copied into the data folder, open to all users, and the old log goes.</summary>
     <Fact>
     Public Sub DataFilesAreCopiedAndOpenedToUsers()
         File.WriteAllText(Data & "log.txt", "old log")

@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Net.Sockets
 
 Public Class ExitCommandTests
-    ''' <summary>T1: the program started as the README says hides, sends "exit" to 127.0.0.1:10078 and ends.</summary>
+    ''' <summary>The program started as the README says hides, sends "exit" to 127.0.0.1:10078 and ends.</summary>
     <Fact>
     Public Sub StartSendsExitAndQuits()
         Using listener As New UdpClient(New IPEndPoint(IPAddress.Loopback, 10078))

@@ -35,7 +35,7 @@ Public Class ManagerTests
         Add(OpenWithTwoSites, "127.0.0.9", "nine")
     End Function
 
-    ''' <summary>M1: a fresh folder gets its data files and the block rule; the box shows the rule's state.</summary>
+    ''' <summary>A fresh folder gets its data files and the block rule; the box shows the rule's state.</summary>
     <Fact>
     Public Sub OpeningCreatesFilesAndRule()
         Dim manager As frmManager = Dialogs.Open()
@@ -50,7 +50,7 @@ Public Class ManagerTests
         Assert.Empty(Dialogs.Messages)
     End Sub
 
-    ''' <summary>M2: added sites are listed with their names, allowed by the rule and read back on the next start.</summary>
+    ''' <summary>Added sites are listed with their names, allowed by the rule and read back on the next start.</summary>
     <Fact>
     Public Sub AddingSitesAllowsTheirAddresses()
         Dim manager As frmManager = Dialogs.Open()
@@ -77,7 +77,7 @@ Public Class ManagerTests
         Assert.Equal({"127.0.0.5", "127.0.0.9"}, Items(manager.lbox_IP))
     End Sub
 
-    ''' <summary>M2: the placeholder and a name without a dot are refused with their messages.</summary>
+    ''' <summary>The placeholder and a name without a dot are refused with their messages.</summary>
     <Fact>
     Public Sub PlaceholderAndNameWithoutDotAreRefused()
         Dim manager As frmManager = Dialogs.Open()
@@ -88,7 +88,7 @@ Public Class ManagerTests
         Assert.Empty(File.ReadAllLines("C:\ProgramData\rParentControl\wu.dat"))
     End Sub
 
-    ''' <summary>M2: a sixth site needs a GROUPID above 1 in co.dat; without it the purchase message shows.</summary>
+    ''' <summary>A sixth site needs a GROUPID above 1 in co.dat; without it the purchase message shows.</summary>
     <Fact>
     Public Sub FreeVersionStopsAtFiveSites()
         Dim manager As frmManager = Dialogs.Open()
@@ -111,7 +111,7 @@ Public Class ManagerTests
         Assert.Single(Dialogs.Messages)
     End Sub
 
-    ''' <summary>M3: deleting a site removes it, its name and its address from the lists, the files and the rule.</summary>
+    ''' <summary>Deleting a site removes it, its name and its address from the lists, the files and the rule.</summary>
     <Fact>
     Public Sub DeletingSiteBlocksItsAddressAgain()
         Dim manager As frmManager = OpenWithTwoSites()
@@ -125,7 +125,7 @@ Public Class ManagerTests
         Assert.Equal({"127.0.0.9"}, Items(manager.lbox_Temp))
     End Sub
 
-    ''' <summary>M4: the box turns the rule on and off; with no rule RO.dat records the choice.</summary>
+    ''' <summary>The box turns the rule on and off; with no rule RO.dat records the choice.</summary>
     <Fact>
     Public Sub EnableBoxSwitchesRule()
         Dim manager As frmManager = Dialogs.Open()
@@ -139,7 +139,7 @@ Public Class ManagerTests
         Assert.Equal("RULEENABLE=False", DeCrypt(File.ReadAllLines(RuleConfigFileName).Single()))
     End Sub
 
-    ''' <summary>M5: with QGuard.exe beside the program the box writes QR.dat; without it, it says so and unticks.</summary>
+    ''' <summary>With QGuard.exe beside the program the box writes QR.dat; without it, it says so and unticks.</summary>
     <Fact>
     Public Sub QQBoxNeedsQGuard()
         Dim manager As frmManager = Dialogs.Open()
@@ -161,7 +161,7 @@ Public Class ManagerTests
         Assert.Single(Dialogs.Messages)
     End Sub
 
-    ''' <summary>M6: picking a site picks its name and the reverse; the hidden button swaps names and addresses.</summary>
+    ''' <summary>Picking a site picks its name and the reverse; the hidden button swaps names and addresses.</summary>
     <Fact>
     Public Sub PickingSiteOrNamePicksTheOther()
         Dim manager As frmManager = OpenWithTwoSites()

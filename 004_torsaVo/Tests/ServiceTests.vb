@@ -53,7 +53,7 @@ Public Class ServiceTests
         Return DeCrypt(IO.File.ReadAllLines(Path.Combine(Folder, Data & "RO.dat"))(0))
     End Function
 
-    ''' <summary>S1: the service logs its start, writes an empty schedule and runs its first tick.</summary>
+    ''' <summary>The service logs its start, writes an empty schedule and runs its first tick.</summary>
     <Fact>
     Public Sub StartRunsTheWorker()
         Start()
@@ -67,7 +67,7 @@ Public Class ServiceTests
         End Try
     End Sub
 
-    ''' <summary>S2: a tick applies the schedule to RO.dat and the rule, tells the tray and uploads the status.</summary>
+    ''' <summary>A tick applies the schedule to RO.dat and the rule, tells the tray and uploads the status.</summary>
     <Fact>
     Public Sub TickAppliesTheSchedule()
         For Each slot As Char In {"1"c, "0"c}
@@ -115,7 +115,7 @@ Public Class ServiceTests
         End Using
     End Function
 
-    ''' <summary>S3: kill stops the worker, the log says so and the process ends.</summary>
+    ''' <summary>Kill stops the worker, the log says so and the process ends.</summary>
     <Fact>
     Public Sub StopEndsTheService()
         Start()
